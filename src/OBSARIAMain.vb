@@ -92,6 +92,12 @@ Public Class OBSARIAMain
         If SerialPort1.IsOpen = True Then
             ' Send the synchronisation byte first and set the timeout timer
             SerialPort1.Write("q")
+            ' Mono never raises DataReceived, so there a background thread polls the open port.
+            If Type.GetType("Mono.Runtime") IsNot Nothing Then
+                Dim poller As New Threading.Thread(AddressOf PollSerialPort)
+                poller.IsBackground = True
+                poller.Start()
+            End If
            
             If cbDeviceType.SelectedIndex = 0 Then
                 DeviceType = teDevice_Type.MEDIAPLAYER
@@ -141,6 +147,14 @@ Public Class OBSARIAMain
             End While
         End If
 
+    End Sub
+
+    Private Sub PollSerialPort()
+        ' Calls the DataReceived handler whenever bytes are waiting, until the port is closed.
+        While SerialPort1.IsOpen
+            If SerialPort1.BytesToRead > 0 Then SerialPort1_DataReceived(SerialPort1, Nothing)
+            Threading.Thread.Sleep(20)
+        End While
     End Sub
 
     Private Sub myRxData(ByVal mydata As Integer)
