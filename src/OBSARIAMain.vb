@@ -150,9 +150,10 @@ Public Class OBSARIAMain
     End Sub
 
     Private Sub PollSerialPort()
-        ' Calls the DataReceived handler whenever bytes are waiting, until the port is closed.
+        ' Calls the DataReceived handler on the form's thread whenever bytes are waiting, until the
+        ' port is closed. Controls first shown from another thread would belong to that thread.
         While SerialPort1.IsOpen
-            If SerialPort1.BytesToRead > 0 Then SerialPort1_DataReceived(SerialPort1, Nothing)
+            If SerialPort1.BytesToRead > 0 Then Invoke(New Action(Sub() SerialPort1_DataReceived(SerialPort1, Nothing)))
             Threading.Thread.Sleep(20)
         End While
     End Sub
