@@ -400,7 +400,11 @@ Public Class OBSARIAMain
 
     Private Sub Timer2_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer2.Tick
 
-        If guOpenFD = 1 Then
+        ' Mono runs no Tick inside the same timer's Tick, so the dialog is opened by a call of this
+        ' Sub after the tick returns, and Timer2 goes on ticking while the dialog is open.
+        If guOpenFD = 1 And sender Is Timer2 Then
+            BeginInvoke(New EventHandler(AddressOf Timer2_Tick), Me, e)
+        ElseIf guOpenFD = 1 Then
             guOpenFD = 0
             guIsOpenFD = 1
             ofd1.InitialDirectory = "C:\OBSARIA_ZigBee_RF4CE\"
