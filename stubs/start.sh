@@ -14,5 +14,5 @@ export MONO_IOMAP=all LD_PRELOAD=$PWD/stubs/bin/ptyioctl.so
 trap 'kill $(jobs -p) 2>/dev/null' EXIT
 socat pty,raw,echo=0,link="$PORT" pty,raw,echo=0,link=$DONGLE_END &
 while [ ! -e "$PORT" ] || [ ! -e $DONGLE_END ]; do sleep 0.1; done
-(cd src/bin/Debug/net48 && mono WindowsApplication1.exe) &
+(cd src/bin/Debug/net48 && exec mono WindowsApplication1.exe) &
 mono stubs/Dongle/bin/Debug/net48/Dongle.exe $DONGLE_END
