@@ -9,9 +9,11 @@ Module Dongle
         port.Open()
         Dim reader As New Threading.Thread(
             Sub()
-                While port.IsOpen
-                    Dim code As Integer = port.ReadByte()
+                ' -1 is the end of the link, when the form's end of the pty pair is gone.
+                Dim code As Integer = port.ReadByte()
+                While code <> -1
                     Console.WriteLine("<- {0} {1}", ChrW(code), code)
+                    code = port.ReadByte()
                 End While
             End Sub)
         reader.IsBackground = True
