@@ -34,7 +34,7 @@ Public Class OBSARIAMain
 
 
     ''' <summary>
-    ''' These flags are written by the serial thread and read by Timer2 every 500 ms.
+    ''' These flags are written by the DataReceived handler and read by Timer2 every 500 ms.
     ''' </summary>
     Dim guOpenFD As Integer
     Dim guIsOpenFD As Integer
@@ -65,7 +65,7 @@ Public Class OBSARIAMain
         For Each tcPort As String In arrPorts
             cbComPort.Items.Add(tcPort)
         Next
-        cbComPort.SelectedIndex = 0
+        If cbComPort.Items.Count > 0 Then cbComPort.SelectedIndex = 0
 
         'Open File Dialog Sequence
 
@@ -86,8 +86,13 @@ Public Class OBSARIAMain
 
         ' Change the status and then open the serial port
         lblStatus.Text = "Starting Dongle"
-        SerialPort1.PortName = cbComPort.SelectedItem.ToString
-        SerialPort1.Open()
+        ' With no port selected, or one that is missing or in use, the port stays closed and the user is
+        ' told below.
+        Try
+            SerialPort1.PortName = cbComPort.SelectedItem.ToString
+            SerialPort1.Open()
+        Catch
+        End Try
         'if port is open then
         If SerialPort1.IsOpen = True Then
             ' Send the synchronisation byte first and set the timeout timer
@@ -121,7 +126,11 @@ Public Class OBSARIAMain
 
 
     Private Sub SerialPort1_DataReceived(ByVal sender As System.Object, ByVal e As System.IO.Ports.SerialDataReceivedEventArgs) Handles SerialPort1.DataReceived
-       
+        ' The port raises this on its own thread, so the bytes are handled on the form's thread.
+        If InvokeRequired Then
+            Invoke(New SerialDataReceivedEventHandler(AddressOf SerialPort1_DataReceived), sender, e)
+            Return
+        End If
 
         ' if data is available to read then
         If SerialPort1.BytesToRead > 0 Then
@@ -150,10 +159,9 @@ Public Class OBSARIAMain
     End Sub
 
     Private Sub PollSerialPort()
-        ' Calls the DataReceived handler on the form's thread whenever bytes are waiting, until the
-        ' port is closed. Controls first shown from another thread would belong to that thread.
+        ' Calls the DataReceived handler whenever bytes are waiting, until the port is closed.
         While SerialPort1.IsOpen
-            If SerialPort1.BytesToRead > 0 Then Invoke(New Action(Sub() SerialPort1_DataReceived(SerialPort1, Nothing)))
+            If SerialPort1.BytesToRead > 0 Then SerialPort1_DataReceived(SerialPort1, Nothing)
             Threading.Thread.Sleep(20)
         End While
     End Sub
@@ -349,8 +357,7 @@ Public Class OBSARIAMain
                     SendKeys.SendWait("{TAB}")
 
                 Case 64
-                    ' Closing is left to Timer2 so that Me.Close runs on the UI thread rather than
-                    ' the serial thread.
+                    ' Closing is left to Timer2, outside the DataReceived handler.
                     guClose = 1
 
             End Select
@@ -364,7 +371,8 @@ Public Class OBSARIAMain
 
         With ofd1
             SendKeys.Send("+ {tab 2}")
-            .ShowDialog()
+            ' A cancelled dialog plays nothing.
+            If .ShowDialog() <> DialogResult.OK Then Exit Sub
         End With
 
         'Plays the music
@@ -410,12 +418,15 @@ Public Class OBSARIAMain
             ofd1.InitialDirectory = "C:\OBSARIA_ZigBee_RF4CE\"
             ofd1.Filter = "mp3 Files (*.mp3)|*.mp3"
 
+            Dim guAnswer As Integer
             With ofd1
-                .ShowDialog()
+                guAnswer = .ShowDialog()
                 SendKeys.Send("{tab}{tab}{tab}{tab}{tab}{tab}{tab}")
             End With
 
             guIsOpenFD = 0
+            ' A cancelled dialog plays nothing.
+            If guAnswer <> DialogResult.OK Then Exit Sub
 
             'Plays the music
 

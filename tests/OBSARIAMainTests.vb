@@ -105,6 +105,8 @@ Public Class OBSARIAMainTests
     Public Sub WarmStart_PairsWithoutAsking()
         WarmStart()
         Assert.That(Application.OpenForms.Count, [Is].EqualTo(1))
+        ' The dongle's bytes are handled on the form's thread, so the button they show is the form's.
+        Assert.That(OnForm(Function() Ctl(Of Button)("cmdUnpair").InvokeRequired), [Is].False)
         Assert.That(OnForm(Function() Ctl(Of Button)("cmdUnpair").Visible And Not Ctl(Of Button)("cmdDiscovery").Visible))
     End Sub
 
@@ -125,6 +127,9 @@ Public Class OBSARIAMainTests
     <Test>
     Public Sub SelectMediaFile_PlaysItAndSendsTheTitle_AndArtistSendsTheArtist()
         WarmStart()
+        Click("cmdSelectMP3")
+        CancelFileDialog()
+        Assert.That(PlayerState(), Does.StartWith("Stopped"))
         ChooseFileWithButton(taggedSong)
         Expect("Test Song")
         Assert.That(PlayerState(), Does.StartWith("Playing  song.mp3"))
@@ -163,6 +168,8 @@ Public Class OBSARIAMainTests
     Public Sub RemoteFileSelection_ZeroOpensTheDialog_AndAFurtherZeroAcceptsIt()
         WarmStart()
         Send(5, 0)
+        CancelFileDialog()
+        Send(0)
         TypeFileName(WaitForForm("Open"), taggedSong)
         Send(0)
         Expect("Test Song")
@@ -177,6 +184,15 @@ Public Class OBSARIAMainTests
         ' The port was closed, so Start Dongle can open it again.
         Click("cmdStartDongle")
         Expect("q")
+    End Sub
+
+    <Test>
+    Public Sub StartDongle_OnAPortThatCannotBeOpened_SaysDongleNotFound()
+        ' A port that was listed when the form loaded and has gone since.
+        form.Invoke(New Action(Sub() Ctl(Of ComboBox)("cbComPort").SelectedIndex = Ctl(Of ComboBox)("cbComPort").Items.Add("/dev/ttyUSB8")))
+        Click("cmdStartDongle")
+        Answer("Dongle not found", "OK")
+        WaitFor(Function() Status() = "Select configuration required")
     End Sub
 
     ' --- helpers: the user's clicks and answers, and the dongle's bytes ---
@@ -211,6 +227,13 @@ Public Class OBSARIAMainTests
         Click("cmdSelectMP3")
         TypeFileName(WaitForForm("Open"), path)
         Answer("Open", "Open")
+    End Sub
+
+    ' Cancelling plays nothing, and the form waits for a file as before.
+    Private Sub CancelFileDialog()
+        Answer("Open", "Cancel")
+        WaitFor(Function() Application.OpenForms.Count = 1)
+        Assert.That(Status(), [Is].EqualTo("Select media file to play"))
     End Sub
 
     Private Sub TypeFileName(ByVal dialog As Form, ByVal path As String)
