@@ -71,7 +71,7 @@ Public Class OBSARIAMain
 
         guOpenFD = 0
         guIsOpenFD = 0
-        guEnter = 1
+        guEnter = 0
         guClose = 0
         Timer2.Start()
 
@@ -281,7 +281,7 @@ Public Class OBSARIAMain
                     Dim guAnswer As Integer
                     lblStatus.Text = "Pairing"
                     guAnswer = MsgBox("Do you want to pair to the following device:" & vbCr & _
-                                    "          " & gzFilename, vbCritical + vbQuestion + vbYesNo, _
+                                    "          " & gzFilename, vbQuestion + vbYesNo, _
                                     "Pair Request")
 
                     If guAnswer = vbYes Then
@@ -370,7 +370,7 @@ Public Class OBSARIAMain
         ofd1.Filter = "mp3 Files (*.mp3)|*.mp3"
 
         With ofd1
-            SendKeys.Send("+ {tab 2}")
+            SendKeys.Send("+{tab 2}")
             ' A cancelled dialog plays nothing.
             If .ShowDialog() <> DialogResult.OK Then Exit Sub
         End With
@@ -420,8 +420,8 @@ Public Class OBSARIAMain
 
             Dim guAnswer As Integer
             With ofd1
-                guAnswer = .ShowDialog()
                 SendKeys.Send("{tab}{tab}{tab}{tab}{tab}{tab}{tab}")
+                guAnswer = .ShowDialog()
             End With
 
             guIsOpenFD = 0

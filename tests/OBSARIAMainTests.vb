@@ -237,8 +237,8 @@ Public Class OBSARIAMainTests
     End Sub
 
     Private Sub TypeFileName(ByVal dialog As Form, ByVal path As String)
-        ' The keys that the program sends into a new dialog (Enter from Timer2, or shift+space and
-        ' two tabs) land first; the path is typed after them.
+        ' The keys that the program sends as it opens a dialog (tabs) land first; the path is typed
+        ' after them.
         Threading.Thread.Sleep(1500)
         form.Invoke(New Action(
             Sub()
