@@ -127,8 +127,10 @@ Public Class OBSARIAMainTests
     <Test>
     Public Sub SelectMediaFile_PlaysItAndSendsTheTitle_AndArtistSendsTheArtist()
         WarmStart()
-        Click("cmdSelectMP3")
+        Dim selecting As IAsyncResult = Click("cmdSelectMP3")
         CancelFileDialog()
+        ' A click that the closing dialog's loop takes is lost, so the first click's handler returns first.
+        Assert.That(selecting.AsyncWaitHandle.WaitOne(10000), "the click did not return")
         Assert.That(PlayerState(), Does.StartWith("Stopped"))
         ChooseFileWithButton(taggedSong)
         Expect("Test Song")
@@ -267,9 +269,9 @@ Public Class OBSARIAMainTests
         Return parent.Controls.Cast(Of Control)().SelectMany(Function(c) {c}.Concat(All(c)))
     End Function
 
-    Private Sub Click(ByVal button As String)
-        form.BeginInvoke(New Action(Sub() Ctl(Of Button)(button).PerformClick()))
-    End Sub
+    Private Function Click(ByVal button As String) As IAsyncResult
+        Return form.BeginInvoke(New Action(Sub() Ctl(Of Button)(button).PerformClick()))
+    End Function
 
     Private Sub Send(ParamArray codes As Byte())
         dongle.Write(codes, 0, codes.Length)
