@@ -458,8 +458,8 @@ Public Class OBSARIAMain
 
     Private Sub cmdUnpair_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdUnpair.Click
         AxWindowsMediaPlayer1.Ctlcontrols.stop()
-        ' 9 is E_TX_CMD_UNPAIR, so the dongle's UNPAIR reply resets the display.
-        Header = 9
+        ' The dongle's UNPAIR reply then resets the display.
+        Header = teRX_COMMANDS.E_TX_CMD_UNPAIR
         SerialPort1.Write("t")
     End Sub
 
