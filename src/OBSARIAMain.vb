@@ -173,7 +173,6 @@ Public Class OBSARIAMain
         Static guDeviceDiscovery As Integer
         Static guByteCntr As Integer = 0
         Static gzFilename As String
-        Dim gzAddress As String
 
 
 
@@ -268,8 +267,7 @@ Public Class OBSARIAMain
             ' ChrW. The counter resets after the 16th byte, so a short or split name shifts every
             ' later byte.
             guByteCntr = guByteCntr + 1
-            gzAddress = ChrW(mydata)
-            gzFilename = gzFilename & gzAddress
+            gzFilename = gzFilename & ChrW(mydata)
             If guByteCntr = 16 Then
 
                 gbFilenameProcess = 0
