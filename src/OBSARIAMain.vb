@@ -169,10 +169,10 @@ Public Class OBSARIAMain
     Private Sub myRxData(ByVal mydata As Integer)
 
         ' These are Static so that a device name can be built up across many DataReceived events.
-        Static gbFilenameProcess As Integer
+        Static gbDeviceNameProcess As Integer
         Static guDeviceDiscovery As Integer
         Static guByteCntr As Integer = 0
-        Static gzFilename As String
+        Static gzDeviceName As String
 
 
 
@@ -202,13 +202,13 @@ Public Class OBSARIAMain
                     End If
 
                 Case teRX_COMMANDS.E_TX_CMD_ASS_REQ
-                    gbFilenameProcess = 1
+                    gbDeviceNameProcess = 1
 
                 Case teRX_COMMANDS.E_TX_CMD_UNPAIR
                     AxWindowsMediaPlayer1.Ctlcontrols.stop()
                     ' Clearing the flag stops any further bytes being taken as part of a device
                     ' name. With Header back at NET_STARTED, the form waits for pairing again.
-                    gbFilenameProcess = 0
+                    gbDeviceNameProcess = 0
                     Header = teRX_COMMANDS.E_TX_CMD_NET_STARTED
                     lblStatus.Text = "Press OK on remote to scan for devices"
                     lblPair1.Text = "1) .............................."
@@ -238,7 +238,7 @@ Public Class OBSARIAMain
 
                 Case teRX_COMMANDS.E_TX_CMD_WARMSTART
                     guDeviceDiscovery = 1
-                    gbFilenameProcess = 1
+                    gbDeviceNameProcess = 1
                     Timer1.Stop()
                     cbComPort.Enabled = False
                     cbDeviceType.Enabled = False
@@ -261,16 +261,16 @@ Public Class OBSARIAMain
                 Case teRX_COMMANDS.E_TX_CMD_WARMFAILED
             End Select
             ' else store the data in the structure
-        ElseIf gbFilenameProcess = 1 Then
+        ElseIf gbDeviceNameProcess = 1 Then
 
             ' The device name is always exactly 16 bytes, each byte becoming one character through
             ' ChrW. The counter resets after the 16th byte, so a short or split name shifts every
             ' later byte.
             guByteCntr = guByteCntr + 1
-            gzFilename = gzFilename & ChrW(mydata)
+            gzDeviceName = gzDeviceName & ChrW(mydata)
             If guByteCntr = 16 Then
 
-                gbFilenameProcess = 0
+                gbDeviceNameProcess = 0
                 guByteCntr = 0
 
                 ' After a WARMSTART the next name is accepted without asking, and the flag is
@@ -279,12 +279,12 @@ Public Class OBSARIAMain
                     Dim guAnswer As Integer
                     lblStatus.Text = "Pairing"
                     guAnswer = MsgBox("Do you want to pair to the following device:" & vbCr & _
-                                    "          " & gzFilename, vbQuestion + vbYesNo, _
+                                    "          " & gzDeviceName, vbQuestion + vbYesNo, _
                                     "Pair Request")
 
                     If guAnswer = vbYes Then
                         cmdDiscovery.Visible = False
-                        lblPair1.Text = "1) " & gzFilename
+                        lblPair1.Text = "1) " & gzDeviceName
                         SerialPort1.Write("s")
                         txtArtist.Enabled = True
 
@@ -296,24 +296,24 @@ Public Class OBSARIAMain
                         Header = teRX_COMMANDS.E_TX_CMD_DATA_RX
                         lblStatus.Text = "Select media file to play"
                         SerialPort1.Write("z")
-                        gzFilename = ""
+                        gzDeviceName = ""
                     Else
                         ' On refusal the dongle gets "t" and only an UNPAIR byte is expected next.
                         Header = teRX_COMMANDS.E_TX_CMD_UNPAIR
                         SerialPort1.Write("t")
-                        gzFilename = ""
+                        gzDeviceName = ""
                     End If
                 Else
 
                     guDeviceDiscovery = 0
-                    lblPair1.Text = "1) " & gzFilename
+                    lblPair1.Text = "1) " & gzDeviceName
                     txtArtist.Enabled = True
                     txtTrack.Enabled = True
                     cmdSelectMP3.Enabled = True
                     AxWindowsMediaPlayer1.Visible = True
                     Header = teRX_COMMANDS.E_TX_CMD_DATA_RX
                     lblStatus.Text = "Select media file to play"
-                    gzFilename = ""
+                    gzDeviceName = ""
 
                 End If
             End If
